@@ -1,0 +1,37 @@
+Imports Xunit
+
+Public Class TxtContaTests
+
+    Private Sub AssertRechazada(ByVal Caja As TextConta.TxtConta)
+        Assert.Equal(Rechazo, Caja.Text)
+        Assert.False(Caja.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub FiltrosYExtrae()
+        Assert.Equal("403", TextConta.TxtConta.FilterString("4.03x", "0123456789"))
+        Assert.Null(TextConta.TxtConta.FilterString("x.xx", "0123456789"))
+        Assert.Equal("030", TextConta.TxtConta.Extrae("4030100", 2, 3))
+    End Sub
+
+    <Fact>
+    Public Sub NuevaCajaSinLicenciaRechaza()
+        Dim Caja As New TextConta.TxtConta()
+        AssertRechazada(Caja)
+        Assert.Equal("#&##&##&##&###", Caja.Mask)
+        Assert.Equal("0", Caja.Cuenta)
+        Assert.Equal(0L, Caja.NivelCuenta)
+    End Sub
+
+    <Fact>
+    Public Sub SetTextTeclearYResetSinLicenciaRechazan()
+        Dim Caja As New TextConta.TxtConta()
+        Caja.SetText("40301")
+        AssertRechazada(Caja)
+        Teclear(Caja, "4"c)
+        AssertRechazada(Caja)
+        Caja.Reset = True
+        AssertRechazada(Caja)
+    End Sub
+
+End Class

@@ -1,0 +1,80 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+Public Module Teclado
+    ' The refusal text both boxes set when their licence marker is missing.
+    Public Const Rechazo As String = "Fuck You - Deja de Truchar"
+
+    ' Hands a key to the box as a form would, through Control.OnKeyPress.
+    Public Sub Teclear(ByVal Caja As Control, ByVal Tecla As Char)
+        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance) _
+            .Invoke(Caja, New Object() {New KeyPressEventArgs(Tecla)})
+    End Sub
+End Module
+
+Public Class TxtMonedaTests
+
+    Private Function NuevaCaja() As TxtMoneda.TxtMoneda
+        Dim Caja As New TxtMoneda.TxtMoneda()
+        Caja.TxtMonedaDecimales = "2"
+        Return Caja
+    End Function
+
+    Private Sub AssertRechazada(ByVal Caja As TxtMoneda.TxtMoneda)
+        Assert.Equal(Rechazo, Caja.Text)
+        Assert.False(Caja.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub FiltrosConservanSoloSusCaracteres()
+        Assert.Equal("ac", TxtMoneda.TxtMoneda.FilterString("abcd", "ca"))
+        Assert.Equal("1234", TxtMoneda.TxtMoneda.SoloNumeros("-1.23,4x"))
+        Assert.Equal("-123,4", TxtMoneda.TxtMoneda.Numeros("-1.23,4x"))
+        Assert.Equal("-1.23,4", TxtMoneda.TxtMoneda.NumerosCompletos("-1.23,4x"))
+        Assert.Null(TxtMoneda.TxtMoneda.SoloNumeros("abc"))
+    End Sub
+
+    <Fact>
+    Public Sub ReemplazarDevuelveVacioSinTexto()
+        Assert.Equal("12.5", TxtMoneda.TxtMoneda.Reemplazar("12,5", ",", "."))
+        Assert.Equal("", TxtMoneda.TxtMoneda.Reemplazar(Nothing, ",", "."))
+    End Sub
+
+    <Fact>
+    Public Sub DecimalesTomaLoQueSigueAlPrimerPunto()
+        Dim Caja = NuevaCaja()
+        Assert.Equal("56.7", Caja.Decimales("1234.56.7"))
+        Assert.Null(Caja.Decimales("1234"))
+    End Sub
+
+    <Fact>
+    Public Sub NuevaCajaVaciaYHabilitada()
+        Dim Caja = NuevaCaja()
+        Assert.Equal("", Caja.Text)
+        Assert.True(Caja.Enabled)
+        Assert.Equal("0", Caja.TxtMonedaBase)
+    End Sub
+
+    <Fact>
+    Public Sub TeclearSinLicenciaRechaza()
+        Dim Caja = NuevaCaja()
+        Teclear(Caja, "5"c)
+        AssertRechazada(Caja)
+    End Sub
+
+    <Fact>
+    Public Sub TextoTextSinLicenciaRechaza()
+        Dim Caja = NuevaCaja()
+        Assert.Throws(Of FormatException)(Sub() Caja.TextoText("1.234,56"))
+        AssertRechazada(Caja)
+    End Sub
+
+    <Fact>
+    Public Sub TextoSQLSinLicenciaRechaza()
+        Dim Caja = NuevaCaja()
+        Assert.Throws(Of InvalidCastException)(Sub() Caja.TextoSQL("1234.56"))
+        AssertRechazada(Caja)
+    End Sub
+
+End Class
