@@ -2,11 +2,6 @@ Imports Xunit
 
 Public Class TxtContaTests
 
-    Private Sub AssertRechazada(ByVal Caja As TextConta.TxtConta)
-        Assert.Equal(Rechazo, Caja.Text)
-        Assert.False(Caja.Enabled)
-    End Sub
-
     <Fact>
     Public Sub FiltrosYExtrae()
         Assert.Equal("403", TextConta.TxtConta.FilterString("4.03x", "0123456789"))

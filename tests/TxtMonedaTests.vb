@@ -1,17 +1,4 @@
-Imports System.Reflection
-Imports System.Windows.Forms
 Imports Xunit
-
-Public Module Teclado
-    ' The refusal text both boxes set when their licence marker is missing.
-    Public Const Rechazo As String = "Fuck You - Deja de Truchar"
-
-    ' Hands a key to the box as a form would, through Control.OnKeyPress.
-    Public Sub Teclear(ByVal Caja As Control, ByVal Tecla As Char)
-        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance) _
-            .Invoke(Caja, New Object() {New KeyPressEventArgs(Tecla)})
-    End Sub
-End Module
 
 Public Class TxtMonedaTests
 
@@ -20,11 +7,6 @@ Public Class TxtMonedaTests
         Caja.TxtMonedaDecimales = "2"
         Return Caja
     End Function
-
-    Private Sub AssertRechazada(ByVal Caja As TxtMoneda.TxtMoneda)
-        Assert.Equal(Rechazo, Caja.Text)
-        Assert.False(Caja.Enabled)
-    End Sub
 
     <Fact>
     Public Sub FiltrosConservanSoloSusCaracteres()
