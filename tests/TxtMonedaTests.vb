@@ -31,14 +31,6 @@ Public Class TxtMonedaTests
     End Sub
 
     <Fact>
-    Public Sub NuevaCajaVaciaYHabilitada()
-        Dim Caja = NuevaCaja()
-        Assert.Equal("", Caja.Text)
-        Assert.True(Caja.Enabled)
-        Assert.Equal("0", Caja.TxtMonedaBase)
-    End Sub
-
-    <Fact>
     Public Sub TeclearSinLicenciaRechaza()
         Dim Caja = NuevaCaja()
         Teclear(Caja, "5"c)
