@@ -21,8 +21,11 @@ Public Class TxtContaTests
     <Fact>
     Public Sub SetTextTeclearYResetSinLicenciaRechazan()
         Dim Caja As New TextConta.TxtConta()
+        Dim Avisos As Integer = 0
+        AddHandler Caja.TextChanged, Sub() Avisos += 1
         Caja.SetText("40301")
         AssertRechazada(Caja)
+        Assert.NotEqual(0, Avisos)
         Teclear(Caja, "4"c)
         AssertRechazada(Caja)
         Caja.Reset = True

@@ -32,7 +32,8 @@ Public Class TxtMonedaTests
 
     <Fact>
     Public Sub TeclearSinLicenciaRechaza()
-        Dim Caja = NuevaCaja()
+        Dim Caja As New TxtMoneda.TxtMoneda()
+        Assert.Equal("2", Caja.TxtMonedaDecimales)
         Teclear(Caja, "5"c)
         AssertRechazada(Caja)
     End Sub

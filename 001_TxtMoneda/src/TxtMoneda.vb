@@ -6,7 +6,7 @@ Imports System.ComponentModel
 Public Class TxtMoneda
     Inherits System.Windows.Forms.TextBox
 
-    Private CantidadDecimales As String
+    Private CantidadDecimales As String = "2"
     Private Menos As String
     Private TextBase As String
     Private Coma As String
@@ -147,6 +147,7 @@ Public Class TxtMoneda
             '************************************************************************************************************
             '******** Ensamblado del control y Actualiza Propiedad de texto*********************************************
             '************************************************************************************************************
+            StrCadena = Menos & Math.Abs(Fix(CDec(Text))).ToString("#,##0", New System.Globalization.NumberFormatInfo With {.NumberGroupSeparator = "."}) & IIf(StrCadena2 = "", "", ",")
             For c = 0 To Len(StrCadena) - 1
                 If StrCadena.Substring(c, 1) = "," Then
                     StrCadena3 = StrCadena3 & StrCadena.Substring(c, 1) & StrCadena2
@@ -271,6 +272,8 @@ Public Class TxtMoneda
                 Next a
                 ParteEntera = V
                 StrCadena = Menos & ParteEntera
+            Else
+                StrCadena = Menos & Math.Abs(Fix(CDec(Text))).ToString("#,##0", New System.Globalization.NumberFormatInfo With {.NumberGroupSeparator = "."}) & IIf(StrCadena2 = "", "", ",")
             End If
             '******** Ensamblado del control y Actualiza Propiedad de texto**********************************************
             For c = 0 To Len(StrCadena) - 1

@@ -135,7 +135,6 @@ Public Class TxtConta
                     Me.SelectionStart = CInt(MiSelId)
                 End If
             Case Keys.Delete
-                Me.Text = ""
                 ' Every slot from the caret to the end returns to its placeholder: "." for
                 ' separators, "x" for digits.
                 For i = MiSelId To UBound(aMask)
@@ -158,7 +157,7 @@ Public Class TxtConta
     End Sub
 
     Protected Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)
-
+        MyBase.OnKeyUp(e)
     End Sub
 
     Private Sub TxtConta1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
@@ -313,8 +312,10 @@ Public Class TxtConta
         On Error Resume Next
         If txt = "" Then
             For i = 0 To tmpMask.Length - 1
-                If tmpMask.Substring(i, 1) = "#" Or tmpMask.Substring(i, 1) = "&" Then
+                If tmpMask.Substring(i, 1) = "#" Then
                     aMask.SetValue("x"c, i)
+                ElseIf tmpMask.Substring(i, 1) = "&" Then
+                    aMask.SetValue("."c, i)
                 Else
                     aMask.SetValue(CChar(tmpMask.Substring(i, 1)), i)
                 End If
@@ -443,6 +444,7 @@ Public Class TxtConta
             Me.Text = "Fuck You - Deja de Truchar"
             Me.Enabled = False
         End If
+        MyBase.OnTextChanged(e)
     End Sub
 
 End Class
