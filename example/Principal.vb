@@ -4,7 +4,6 @@ Module Principal
 
     Sub Main()
         Dim Moneda As New TxtMoneda.TxtMoneda()
-        Moneda.TxtMonedaDecimales = "2"
         Dim Conta As New TextConta.TxtConta()
         Conta.Top = Moneda.Bottom + 10
         Dim Formulario As New Form()

@@ -2,12 +2,6 @@ Imports Xunit
 
 Public Class TxtMonedaTests
 
-    Private Function NuevaCaja() As TxtMoneda.TxtMoneda
-        Dim Caja As New TxtMoneda.TxtMoneda()
-        Caja.TxtMonedaDecimales = "2"
-        Return Caja
-    End Function
-
     <Fact>
     Public Sub FiltrosConservanSoloSusCaracteres()
         Assert.Equal("ac", TxtMoneda.TxtMoneda.FilterString("abcd", "ca"))
@@ -25,7 +19,7 @@ Public Class TxtMonedaTests
 
     <Fact>
     Public Sub DecimalesTomaLoQueSigueAlPrimerPunto()
-        Dim Caja = NuevaCaja()
+        Dim Caja As New TxtMoneda.TxtMoneda()
         Assert.Equal("56.7", Caja.Decimales("1234.56.7"))
         Assert.Null(Caja.Decimales("1234"))
     End Sub
@@ -40,14 +34,14 @@ Public Class TxtMonedaTests
 
     <Fact>
     Public Sub TextoTextSinLicenciaRechaza()
-        Dim Caja = NuevaCaja()
+        Dim Caja As New TxtMoneda.TxtMoneda()
         Assert.Throws(Of FormatException)(Sub() Caja.TextoText("1.234,56"))
         AssertRechazada(Caja)
     End Sub
 
     <Fact>
     Public Sub TextoSQLSinLicenciaRechaza()
-        Dim Caja = NuevaCaja()
+        Dim Caja As New TxtMoneda.TxtMoneda()
         Assert.Throws(Of InvalidCastException)(Sub() Caja.TextoSQL("1234.56"))
         AssertRechazada(Caja)
     End Sub
