@@ -83,7 +83,7 @@ Public Class TxtConta
         Next
     End Sub
 
-    Private Sub TxtConta1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub TxtConta_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim MiSelId As Object
         Dim j As Long
         Dim k As Long
@@ -160,7 +160,7 @@ Public Class TxtConta
         MyBase.OnKeyUp(e)
     End Sub
 
-    Private Sub TxtConta1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+    Private Sub TxtConta_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         Dim MiSelId As Object
         'debemos ser capaces de colocar siempre el cursor
         'en una posicion valida
