@@ -64,13 +64,10 @@ Public Class TxtMoneda
 
     Public Sub TextoText(ByVal letter As String)
         Dim a As Integer
-        Dim ua As Integer
         Dim b As Integer
         Dim c As Integer
         Dim V As String
-        Dim K As String
         Dim cadena As String
-        Dim i As Integer
         Dim StrCadena As String
         Dim StrCadena2 As String
         Dim StrCadena3 As String
@@ -166,13 +163,10 @@ Public Class TxtMoneda
 
     Public Sub TextoSQL(ByVal letter As String)
         Dim a As Integer
-        Dim ua As Integer
         Dim b As Integer
         Dim c As Integer
         Dim V As String
-        Dim K As String
         Dim cadena As String
-        Dim i As Integer
         Dim StrCadena As String
         Dim StrCadena2 As String
         Dim StrCadena3 As String
@@ -321,27 +315,15 @@ Public Class TxtMoneda
         FilterString = Result
     End Function
     Public Shared Function SoloNumeros(ByVal Micadena As String) As String
-        Dim ValidCharacters As String
-        Dim Result As String
-        ValidCharacters = "0123456789"
-        Result = FilterString(Micadena, ValidCharacters)
-        Return Result
+        Return FilterString(Micadena, "0123456789")
 
     End Function
     Public Shared Function Numeros(ByVal Micadena As String) As String
-        Dim ValidCharacters As String
-        Dim Result As String
-        ValidCharacters = "-,0123456789"
-        Result = FilterString(Micadena, ValidCharacters)
-        Return Result
+        Return FilterString(Micadena, "-,0123456789")
 
     End Function
     Public Shared Function NumerosCompletos(ByVal Micadena As String) As String
-        Dim ValidCharacters As String
-        Dim Result As String
-        ValidCharacters = "-,.0123456789"
-        Result = FilterString(Micadena, ValidCharacters)
-        Return Result
+        Return FilterString(Micadena, "-,.0123456789")
     End Function
     Public Shared Function Reemplazar(ByVal micadena As String, ByVal cadena As String, ByVal Nuevo As String) As String
         If micadena = "" Then
@@ -383,8 +365,8 @@ Public Class TxtMoneda
             Exit Sub
         End If
         Dim ascii As Short = Asc(e.KeyChar)
-        Dim Caracteres As Object = ("-1234567890" & Chr(8) & Chr(13))
-        If InStr(CStr(Caracteres), CStr(Chr(ascii))) = 0 Then
+        Dim Caracteres As String = "-1234567890" & Chr(8) & Chr(13)
+        If InStr(Caracteres, Chr(ascii)) = 0 Then
 
             If ascii = 46 Then 'encuentra coma
                 If Coma = "" Then
