@@ -30,7 +30,7 @@ Public Class TxtConta
     Public Property Reset() As Boolean
         Get
             ' Always reads as False; only setting True has an effect.
-            Return 0
+            Return False
         End Get
         Set(ByVal Value As Boolean)
             If Value = True Then
@@ -62,7 +62,7 @@ Public Class TxtConta
         On Error Resume Next
         Me.Text = tmpMask
         Me.Text = Me.Text.Replace("#", "x")
-        Me.Text = Me.Text.Replace("&", Chr(46))
+        Me.Text = Me.Text.Replace("&", ".")
 
         'genera la mascara y una que marcara las posiciones posibles a escribir
         ReDim aMask(Me.Text.Length - 1)
@@ -166,14 +166,14 @@ Public Class TxtConta
         'en una posicion valida
         MiSelId = Me.SelectionStart
         On Error Resume Next
-        If Asc(e.KeyChar) = 8 Then 'retroceso
+        If Asc(e.KeyChar) = Keys.Back Then 'retroceso
             If MiSelId <> 0 Then
                 ' The slot before the caret returns to its placeholder. The two decrements and
                 ' the later +1 move the caret one position left.
                 Select Case CStr(aMskMask.GetValue(MiSelId - 1))
                     Case "&"
                         MiSelId = MiSelId - 1
-                        aMask.SetValue(Chr(46), MiSelId)
+                        aMask.SetValue("."c, MiSelId)
                         MiSelId = MiSelId - 1
                     Case Else
                         MiSelId = MiSelId - 1

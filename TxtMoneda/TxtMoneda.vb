@@ -365,7 +365,7 @@ Public Class TxtMoneda
             Exit Sub
         End If
         Dim ascii As Short = Asc(e.KeyChar)
-        Dim Caracteres As String = "-1234567890" & Chr(8) & Chr(13)
+        Dim Caracteres As String = "-1234567890" & vbBack & vbCr
         If InStr(Caracteres, Chr(ascii)) = 0 Then
 
             If ascii = 46 Then 'encuentra coma
