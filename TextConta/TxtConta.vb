@@ -132,7 +132,7 @@ Public Class TxtConta
                 Next
                 If Flag = False Then
                     MiSelId = 0
-                    Me.SelectionStart = CInt(MiSelId)
+                    Me.SelectionStart = MiSelId
                 End If
             Case Keys.Delete
                 ' Every slot from the caret to the end returns to its placeholder: "." for
@@ -301,7 +301,7 @@ Public Class TxtConta
     '<FUNCTION>
     Public Shared Function Extrae(ByVal MiCadena As String, ByVal inicio As Long, ByVal cuantos As Long) As String
         ' inicio is 1-based.
-        Return MiCadena.Substring(CType(inicio - 1, Integer), CType(cuantos, Integer))
+        Return MiCadena.Substring(inicio - 1, cuantos)
     End Function
     '<FUNCTION>
 
