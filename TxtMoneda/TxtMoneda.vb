@@ -126,8 +126,6 @@ Public Class TxtMoneda
 
             '****************************************************************************************************
 
-            StrCadena = Text
-
             '******************************* Redondeo de Decimales************************************************
             Text = CStr(Math.Round(Convert.ToDecimal(Text), Convert.ToInt16(CantidadDecimales)))
             '****************************************************************************************************
@@ -215,8 +213,6 @@ Public Class TxtMoneda
             ParteEntera = V
             Text = Menos & ParteEntera & Coma & ParteDecimal
 
-            '****************************** Guarda el texto ensamblado en variable********************
-            StrCadena = Text
             '******************************* Redondeo de Decimales************************************************
 
             Text = Math.Round(CDec(Text.Replace(".", "")), Convert.ToInt16(CantidadDecimales))
