@@ -142,7 +142,7 @@ Public Class TxtMoneda
             '************************************************************************************************************
             '******** Ensamblado del control y Actualiza Propiedad de texto*********************************************
             '************************************************************************************************************
-            StrCadena = Menos & Math.Abs(Fix(CDec(Text))).ToString("#,##0", New System.Globalization.NumberFormatInfo With {.NumberGroupSeparator = "."}) & IIf(StrCadena2 = "", "", ",")
+            StrCadena = Menos & ParteEnteraConPuntos(Text) & IIf(StrCadena2 = "", "", ",")
             For c = 0 To Len(StrCadena) - 1
                 If StrCadena.Substring(c, 1) = "," Then
                     StrCadena3 = StrCadena3 & StrCadena.Substring(c, 1) & StrCadena2
@@ -263,7 +263,7 @@ Public Class TxtMoneda
                 ParteEntera = V
                 StrCadena = Menos & ParteEntera
             Else
-                StrCadena = Menos & Math.Abs(Fix(CDec(Text))).ToString("#,##0", New System.Globalization.NumberFormatInfo With {.NumberGroupSeparator = "."}) & IIf(StrCadena2 = "", "", ",")
+                StrCadena = Menos & ParteEnteraConPuntos(Text) & IIf(StrCadena2 = "", "", ",")
             End If
             '******** Ensamblado del control y Actualiza Propiedad de texto**********************************************
             For c = 0 To Len(StrCadena) - 1
@@ -347,6 +347,10 @@ Public Class TxtMoneda
 
         Return V
 
+    End Function
+    Private Shared Function ParteEnteraConPuntos(ByVal Valor As String) As String
+        ' La parte entera, sin signo, con "." como separador de miles.
+        Return Math.Abs(Fix(CDec(Valor))).ToString("#,##0", New System.Globalization.NumberFormatInfo With {.NumberGroupSeparator = "."})
     End Function
     Private Sub TxtMoneda_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If Not MyBase.ReadOnly Then
